@@ -5,6 +5,11 @@ Partial Module CodeAlg
     Public WithEvents _Полезные_объекты0_Полезные_объекты0 As runF
     Public WithEvents Окно10КлиентСервер10 As runCS
     Public WithEvents Окно10Текстовый_документ10 As runRT
+    Public WithEvents Окно10Текст10 As runT
+    Public WithEvents Окно10Текст20 As runT
+    Public WithEvents Окно10ТекстФайл0 As runT
+    Public WithEvents Окно20Текст10 As runT
+    Public WithEvents Окно30Текст10 As runT
 
     Sub Окно10Окно10_DisposedEnd(sender As Object, e As System.EventArgs) Handles Окно10Окно10.Disposed
         ' Only a window marked as MainForm ends the application when it is disposed. Other windows
@@ -92,17 +97,17 @@ Partial Module CodeAlg
             Окно30Окно30.Hide()
         End If
     End Sub
-    Sub Окно30Текст10_KeyPressNado(sender As Object, e As System.Windows.Forms.KeyPressEventArgs)
+    Sub Окно30Текст10_KeyPressNado(sender As Object, e As System.Windows.Forms.KeyPressEventArgs) Handles Окно30Текст10.KeyPress
         e.Handled = TextBoxAllow(sender, e)
     End Sub
 
-    Sub _Полезные_объекты0_Полезные_объекты0_DisposedEnd(sender As Object, e As System.EventArgs)
+    Sub _Полезные_объекты0_Полезные_объекты0_DisposedEnd(sender As Object, e As System.EventArgs) Handles _Полезные_объекты0_Полезные_объекты0.Disposed
         If DaOrNet(_Полезные_объекты0_Полезные_объекты0.Props.MainForm) = True Then
             proj.isCLOSING = True
             Application.Exit()
         End If
     End Sub
-    Sub _Полезные_объекты0_Полезные_объекты0_FormClosingNado(sender As Object, e As System.Windows.Forms.FormClosingEventArgs)
+    Sub _Полезные_объекты0_Полезные_объекты0_FormClosingNado(sender As Object, e As System.Windows.Forms.FormClosingEventArgs) Handles _Полезные_объекты0_Полезные_объекты0.FormClosing
         If DaOrNet(_Полезные_объекты0_Полезные_объекты0.Props.CancelClose) = True Then
             e.Cancel = True
         ElseIf UCase(_Полезные_объекты0_Полезные_объекты0.Props.MainForm) = UCase(trans("Да", False, False, False, False)) Or proj.isCLOSING Then
