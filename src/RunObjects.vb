@@ -6,6 +6,21 @@ Public Class runF
     Inherits Form
     Public MyObj As String, MainForm As String = "Нет", CancelClose As String = "Нет"
     Public ReadOnly Property Props As Object = Me
+    Private InClosing As Boolean
+
+    ''' <summary>
+    ''' Mono's Application.Exit raises FormClosing again on the window whose FormClosing called it;
+    ''' that second one is passed over, as it is under .NET.
+    ''' </summary>
+    Protected Overrides Sub OnFormClosing(e As FormClosingEventArgs)
+        If InClosing Then Return
+        InClosing = True
+        Try
+            MyBase.OnFormClosing(e)
+        Finally
+            InClosing = False
+        End Try
+    End Sub
 End Class
 
 Public Class runB
