@@ -13,8 +13,12 @@ Public Class runCS
     Public Event CommandReceived(sender As Object, e As EventArgs)
     Public Event TextReceived(sender As Object, e As EventArgs)
     Public Event FileReceived(sender As Object, e As EventArgs)
-    Private ReadOnly Log As New Text.StringBuilder, Ui As SynchronizationContext = SynchronizationContext.Current
+    Private ReadOnly Log As New Text.StringBuilder, Ui As New Control
     Private Client As TcpClient, Writer As BinaryWriter, Name As String = Environment.UserName
+
+    Public Sub New()
+        Dim made = Ui.Handle ' made on this thread, the windows', where Ui.BeginInvoke runs the events
+    End Sub
 
     ''' <summary>The connection's log, a line with the time for each thing that happened.</summary>
     Public ReadOnly Property Textboxlog As String
@@ -67,31 +71,31 @@ Public Class runCS
         Try
             connection.Connect(host, CInt(port))
         Catch ex As Exception
-            Ui.Post(Sub() Note("Не удалось подключиться к " & host & ":" & port & ": " & ex.Message), Nothing)
+            Ui.BeginInvoke(New Action(Sub() Note("Не удалось подключиться к " & host & ":" & port & ": " & ex.Message)))
             Return
         End Try
-        Ui.Post(Sub()
+        Ui.BeginInvoke(New Action(Sub()
                     Client = connection
                     Writer = New BinaryWriter(connection.GetStream())
                     Note("Подключились к " & host & ":" & port)
                     Send("N", Name, "", {}, "имя " & Name)
                     RaiseEvent ConnectedToServer(Me, New WinsockConnectedEventArgs(host, port))
-                End Sub, Nothing)
+                End Sub))
         Try
             Dim reader As New BinaryReader(connection.GetStream())
             Do
                 Dim kind = reader.ReadString(), text = reader.ReadString(), more = reader.ReadString(), data = reader.ReadBytes(reader.ReadInt32())
-                Ui.Post(Sub() Receive(kind, text, data), Nothing)
+                Ui.BeginInvoke(New Action(Sub() Receive(kind, text, data)))
             Loop
         Catch ex As Exception
             ' The server closed the connection, it was lost, or Closeclient closed it.
         End Try
-        Ui.Post(Sub()
+        Ui.BeginInvoke(New Action(Sub()
                     If Client Is connection Then Client = Nothing
                     connection.Close()
                     Note("Отключились")
                     RaiseEvent Disconnected(Me, EventArgs.Empty)
-                End Sub, Nothing)
+                End Sub))
     End Sub
 
     Private Sub Receive(kind As String, text As String, data As Byte())
