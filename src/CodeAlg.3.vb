@@ -108,9 +108,9 @@ L8:
         If returnBoolean(RunProj.GetObjFromUniqName("Окно2.Текст1").Props.Text <> "") = True Then GoTo L9
         GoTo L11
 L9:
-        ' The appended commas stop a name matching as the start of a longer one: "Ann," is not
-        ' found in "Anna,Bob,".
-        If returnBoolean(UCase(RunProj.GetObjFromUniqName("_Полезные объекты._Текст").Props.Indexofignorecase(RunProj.GetObjFromUniqName("Окно1.КлиентСервер1").Props.Clientsnames & ",", RunProj.GetObjFromUniqName("Окно2.Текст1").Props.Text & ",", 1)) = UCase(0)) = True Then GoTo L10
+        ' The commas around both stop a name matching as the start or the tail of a longer one:
+        ' ",Ann," and ",nna," are not found in ",Anna,Bob,".
+        If returnBoolean(UCase(RunProj.GetObjFromUniqName("_Полезные объекты._Текст").Props.Indexofignorecase("," & RunProj.GetObjFromUniqName("Окно1.КлиентСервер1").Props.Clientsnames & ",", "," & RunProj.GetObjFromUniqName("Окно2.Текст1").Props.Text & ",", 1)) = UCase(0)) = True Then GoTo L10
         GoTo L11
 L10:
         RunProj.GetObjFromUniqName("Окно1.КлиентСервер1").Props.Nameinnetwork = RunProj.GetObjFromUniqName("Окно2.Текст1").Props.Text

@@ -164,8 +164,9 @@ Partial Module CodeAlg
             ' it. 9999 only caps how much text is taken.
             RunProj.GetObjFromUniqName("Окно1.Память").Props.Value = RunProj.GetObjFromUniqName("_Полезные объекты._Текст").Props.Substring(RunProj.GetObjFromUniqName("Окно1.КлиентСервер1").Props.Receivedcommand, 19, 9999)
             RunProj.GetObjFromUniqName("Окно1.ПамятьЦвет").Props.Value = "индиго"
-            ' The leading vbCrLf puts the info text on a line of its own.
-            RunProj.GetObjFromUniqName("Окно1.ПамятьНаписать").Props.Value = vbCrLf & RunProj.GetObjFromUniqName("Окно1.Память").Props.Value
+            ' The leading vbLf puts the info text on a line of its own; the rich text keeps line
+            ' feeds alone, so the colouring finds the value in it.
+            RunProj.GetObjFromUniqName("Окно1.ПамятьНаписать").Props.Value = vbLf & RunProj.GetObjFromUniqName("Окно1.Память").Props.Value
         End If
         ' Only a whole command equal to "~~Отключиться!", ignoring case, closes the client. Text
         ' around it does not match.
