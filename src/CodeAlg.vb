@@ -125,37 +125,37 @@ Partial Module CodeAlg
         If RunProj.isINITIALIZATED Then Exit Sub
         ' Zavershit is reached only on the normal path. There is no Try, so an exception before it
         ' leaves it uncalled.
-        Dim sd1 As PropertysSobyt = New PropertysSobyt(Окно10КлиентСервер10.MyObj, e, Nothing, "Изменилось число клиентов")
+        Dim sob As PropertysSobyt = New PropertysSobyt(Окно10КлиентСервер10.MyObj, e, Nothing, "Изменилось число клиентов")
         ' The whole list is replaced with Clientsnames on every change, so no stale entries
         ' remain.
         RunProj.GetObjFromUniqName("Окно1.Большой список1").Props.Items = RunProj.GetObjFromUniqName("Окно1.КлиентСервер1").Props.Clientsnames
-        sd1.Zavershit()
+        sob.Zavershit()
     End Sub
     Sub Окно10КлиентСервер10_Connectedtoserver(sender As System.Object, e As WinsockConnectedEventArgs) Handles Окно10КлиентСервер10.ConnectedToServer
         If RunProj.isINITIALIZATED Then Exit Sub
-        Dim sd1 As PropertysSobyt = New PropertysSobyt(Окно10КлиентСервер10.MyObj, e, Nothing, "Присоединились к серверу")
+        Dim sob As PropertysSobyt = New PropertysSobyt(Окно10КлиентСервер10.MyObj, e, Nothing, "Присоединились к серверу")
         RunProj.GetObjFromUniqName("Окно1.КнопкаПодключиться").Props.Text = "Отключиться"
 
         ' Fields are joined with " ~~ ". For name X and value Y this sends "~~Пол ~~ X ~~ Y".
         RunProj.GetObjFromUniqName("Окно1.КлиентСервер1").Props.Sendtoserver("~~Пол ~~ " & RunProj.GetObjFromUniqName("Окно1.КлиентСервер1").Props.Nameinnetwork & " ~~ " & RunProj.GetObjFromUniqName("Окно1.ПамятьПол").Props.Value)
         RunProj.GetObjFromUniqName("Окно1.ПамятьЦвет").Props.Value = "черный"
         RunProj.GetObjFromUniqName("Окно1.ПамятьНаписать").Props.Value = "Подключились к серверу!"
-        sd1.Zavershit()
+        sob.Zavershit()
     End Sub
     Sub Окно10КлиентСервер10_Disconnected(sender As System.Object, e As System.EventArgs) Handles Окно10КлиентСервер10.Disconnected
         If RunProj.isINITIALIZATED Then Exit Sub
         'объявление свойства для записи в список событий
-        Dim sd1 As PropertysSobyt = New PropertysSobyt(Окно10КлиентСервер10.MyObj, e, Nothing, "Отключение")
+        Dim sob As PropertysSobyt = New PropertysSobyt(Окно10КлиентСервер10.MyObj, e, Nothing, "Отключение")
         RunProj.GetObjFromUniqName("Окно1.КнопкаПодключиться").Props.Text = "Подключиться"
         RunProj.GetObjFromUniqName("Окно1.ПамятьЦвет").Props.Value = "черный"
         RunProj.GetObjFromUniqName("Окно1.ПамятьНаписать").Props.Value = "Отключились!"
 
-        sd1.Zavershit()
+        sob.Zavershit()
     End Sub
     Sub Окно10КлиентСервер10_Commandreceived(sender As System.Object, e As System.EventArgs) Handles Окно10КлиентСервер10.CommandReceived
         If RunProj.isINITIALIZATED Then Exit Sub
         'объявление свойства для записи в список событий
-        Dim sd1 As PropertysSobyt = New PropertysSobyt(Окно10КлиентСервер10.MyObj, e, Nothing, "Пришла команда")
+        Dim sob As PropertysSobyt = New PropertysSobyt(Окно10КлиентСервер10.MyObj, e, Nothing, "Пришла команда")
 
         ' The command counts as an info message only if the field that Split returns for " ~~ "
         ' and index 1 equals "~~ИнформацияОб", ignoring case.
@@ -173,25 +173,25 @@ Partial Module CodeAlg
         If returnBoolean(UCase(RunProj.GetObjFromUniqName("Окно1.КлиентСервер1").Props.Receivedcommand) = UCase("~~Отключиться!")) Then
             RunProj.GetObjFromUniqName("Окно1.КлиентСервер1").Props.Closeclient()
         End If
-        sd1.Zavershit()
+        sob.Zavershit()
     End Sub
     Sub Окно10КлиентСервер10_Textreceived(sender As System.Object, e As System.EventArgs) Handles Окно10КлиентСервер10.TextReceived
         If RunProj.isINITIALIZATED Then Exit Sub
         'объявление свойства для записи в список событий
-        Dim sd1 As PropertysSobyt = New PropertysSobyt(Окно10КлиентСервер10.MyObj, e, Nothing, "Пришел текст")
+        Dim sob As PropertysSobyt = New PropertysSobyt(Окно10КлиентСервер10.MyObj, e, Nothing, "Пришел текст")
 
         RunProj.GetObjFromUniqName("Окно1.ПамятьЦвет").Props.Value = "красный"
         RunProj.GetObjFromUniqName("Окно1.ПамятьНаписать").Props.Value = RunProj.GetObjFromUniqName("Окно1.КлиентСервер1").Props.Receivedtext
-        sd1.Zavershit()
+        sob.Zavershit()
     End Sub
     Sub Окно10КлиентСервер10_Filereceived(sender As System.Object, e As System.EventArgs) Handles Окно10КлиентСервер10.FileReceived
         If RunProj.isINITIALIZATED Then Exit Sub
         'объявление свойства для записи в список событий
-        Dim sd1 As PropertysSobyt = New PropertysSobyt(Окно10КлиентСервер10.MyObj, e, Nothing, "Пришел файл")
+        Dim sob As PropertysSobyt = New PropertysSobyt(Окно10КлиентСервер10.MyObj, e, Nothing, "Пришел файл")
 
         RunProj.GetObjFromUniqName("Окно1.ПамятьЦвет").Props.Value = "зеленый"
         RunProj.GetObjFromUniqName("Окно1.ПамятьНаписать").Props.Value = RunProj.GetObjFromUniqName("Окно1.КлиентСервер1").Props.Receivedfile
-        sd1.Zavershit()
+        sob.Zavershit()
     End Sub
 
 End Module
