@@ -65,7 +65,7 @@ Partial Public Class Jobs
 
     <Fact>
     Sub The_port_box_swallows_letters_and_takes_digits_and_control_keys_while_the_host_box_takes_letters()
-        Dim portLetter As New KeyPressEventArgs("a"c), portDigit As New KeyPressEventArgs("7"c), portBack As New KeyPressEventArgs(ChrW(8)), hostLetter As New KeyPressEventArgs("a"c)
+        Dim portLetter As New KeyPressEventArgs("a"c), portDigit As New KeyPressEventArgs("7"c), portBack As New KeyPressEventArgs(ControlChars.Back), hostLetter As New KeyPressEventArgs("a"c)
         Ui(Sub()
                Окно10Текст20_KeyPressNado(Окно10Текст20, portLetter)
                Окно10Текст20_KeyPressNado(Окно10Текст20, portDigit)
