@@ -117,7 +117,11 @@ Partial Public Class Jobs
     <Fact>
     Sub A_name_typed_on_the_server_console_disconnects_that_client()
         Connect()
-        Started.Server.StandardInput.WriteLine(Read(Function() Obj("Окно1.КлиентСервер1").Nameinnetwork))
+        Dim mine As String = Read(Function() Obj("Окно1.КлиентСервер1").Nameinnetwork)
+        ' The console is read on another thread of the server than this connection: wait until the server has the name.
+        Until(Function() Text.RegularExpressions.Regex.IsMatch(CStr(Obj("Окно1.КлиентСервер1").Textboxlog).Split({"Подключились к"}, StringSplitOptions.None).Last(),
+                                                              "Клиенты: (.*,)?" & mine & "(,|\r?$)", Text.RegularExpressions.RegexOptions.Multiline), "the name at the server")
+        Started.Server.StandardInput.WriteLine(mine)
         Until(Function() Obj("Окно1.КнопкаПодключиться").Text = "Подключиться", "the disconnect")
     End Sub
 
